@@ -1,5 +1,3 @@
-Imports System.Linq
-
 ' The jobs of ../shared/JOBS.md, each tried on the program as the README starts it, with the
 ' stand-ins of stubs/: a Prince.exe in a new lower-case folder is chosen in the open dialog.
 Public Class BoardTests
