@@ -39,7 +39,8 @@ static int unhide(Display *d, Window w) {
         return 0;
     for (i = 0; i < count; i++)
         if (atoms[i] != hidden) atoms[kept++] = atoms[i];
-    XChangeProperty(d, w, state, XA_ATOM, 32, PropModeReplace, (unsigned char *)atoms, kept);
+    if (kept < count)
+        XChangeProperty(d, w, state, XA_ATOM, 32, PropModeReplace, (unsigned char *)atoms, kept);
     XFree(atoms);
     return kept < count;
 }
@@ -181,7 +182,7 @@ int PrintWindow(Window w, void *graphics, int flags) {
             ((unsigned *)(image->data + y * image->bytes_per_line))[x] |= 0xff000000;
     if (!GdipCreateBitmapFromScan0(image->width, image->height, image->bytes_per_line, 0x26200a,
                                    image->data, &bitmap)) {
-        /* libgdiplus keeps a Graphics busy while its hdc is out: drawing waits for the release. */
+        /* libgdiplus will not draw on a Graphics whose hdc is out, so the hdc is handed back. */
         GdipReleaseDC(graphics, graphics);
         GdipDrawImageI(graphics, bitmap, 0, 0);
         GdipGetDC(graphics, &graphics);
