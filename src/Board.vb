@@ -71,8 +71,8 @@ Public Class Board
 
         WinAPIs_Boolean = WinAPIs.GetWindowRect(New Runtime.InteropServices.HandleRef(DOSBox_Handle, DOSBox_Handle), DOSBox_Rect)
         ' When the emulator window is gone, the rect call fails. Closing here runs the cleanup in
-        ' FormClosing.
-        If Not WinAPIs_Boolean Then Me.Close()
+        ' FormClosing, and nothing more is drawn.
+        If Not WinAPIs_Boolean Then Me.Close() : Exit Sub
 
         ' Windows reports a minimized window at (-32000, -32000). This form follows the emulator's
         ' state on every tick.
@@ -85,6 +85,7 @@ Public Class Board
             graph = Graphics.FromImage(bmp1)
             WinAPIs_Boolean = WinAPIs.PrintWindow(DOSBox_Handle, graph.GetHdc(), 0)
             graph.ReleaseHdc()
+            graph.Dispose()
 
             graph = Graphics.FromImage(bmp2)
 
@@ -117,9 +118,12 @@ Public Class Board
         Try
 
             Dim DOSBoxProcess() As Process = Process.GetProcessesByName("DOSBox")
-            ' The emulator is killed first because its exe and DLLs cannot be deleted while it
-            ' runs. Any failure skips the remaining deletes silently.
-            DOSBoxProcess(0).Kill()
+            ' The emulator, if it still runs, is killed and waited for first, because its exe and
+            ' DLLs cannot be deleted while it runs. Any failure skips the remaining deletes silently.
+            If DOSBoxProcess.Length > 0 Then
+                DOSBoxProcess(0).Kill()
+                DOSBoxProcess(0).WaitForExit()
+            End If
             My.Computer.FileSystem.DeleteFile("DOSBox.exe", FileIO.UIOption.OnlyErrorDialogs, FileIO.RecycleOption.DeletePermanently)
             My.Computer.FileSystem.DeleteFile("DOSBox.conf", FileIO.UIOption.OnlyErrorDialogs, FileIO.RecycleOption.DeletePermanently)
             My.Computer.FileSystem.DeleteFile("mapperFX.map", FileIO.UIOption.OnlyErrorDialogs, FileIO.RecycleOption.DeletePermanently)
