@@ -29,7 +29,7 @@ Partial Class Board
         Me.Caption = New System.Windows.Forms.Label
         Me.CloseButton = New System.Windows.Forms.Button
         Me.Minimize = New System.Windows.Forms.Button
-        Me.Button1 = New System.Windows.Forms.Button
+        Me.AboutButton = New System.Windows.Forms.Button
         CType(Me.Frame, System.ComponentModel.ISupportInitialize).BeginInit()
         Me.SuspendLayout()
         '
@@ -100,19 +100,19 @@ Partial Class Board
         Me.Minimize.Text = "-"
         Me.Minimize.UseVisualStyleBackColor = True
         '
-        'Button1
+        'AboutButton
         '
-        Me.Button1.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
-        Me.Button1.Font = New System.Drawing.Font("Microsoft Sans Serif", 18.0!, System.Drawing.FontStyle.Bold, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
-        Me.Button1.ForeColor = System.Drawing.Color.DodgerBlue
-        Me.Button1.Location = New System.Drawing.Point(325, 1)
-        Me.Button1.Margin = New System.Windows.Forms.Padding(0)
-        Me.Button1.Name = "Button1"
-        Me.Button1.Size = New System.Drawing.Size(32, 32)
-        Me.Button1.TabIndex = 8
-        Me.Button1.TabStop = False
-        Me.Button1.Text = "i"
-        Me.Button1.UseVisualStyleBackColor = True
+        Me.AboutButton.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
+        Me.AboutButton.Font = New System.Drawing.Font("Microsoft Sans Serif", 18.0!, System.Drawing.FontStyle.Bold, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
+        Me.AboutButton.ForeColor = System.Drawing.Color.DodgerBlue
+        Me.AboutButton.Location = New System.Drawing.Point(325, 1)
+        Me.AboutButton.Margin = New System.Windows.Forms.Padding(0)
+        Me.AboutButton.Name = "AboutButton"
+        Me.AboutButton.Size = New System.Drawing.Size(32, 32)
+        Me.AboutButton.TabIndex = 8
+        Me.AboutButton.TabStop = False
+        Me.AboutButton.Text = "i"
+        Me.AboutButton.UseVisualStyleBackColor = True
         '
         'Board
         '
@@ -121,7 +121,7 @@ Partial Class Board
         Me.BackColor = System.Drawing.Color.DodgerBlue
         Me.BackgroundImageLayout = System.Windows.Forms.ImageLayout.Stretch
         Me.ClientSize = New System.Drawing.Size(420, 176)
-        Me.Controls.Add(Me.Button1)
+        Me.Controls.Add(Me.AboutButton)
         Me.Controls.Add(Me.Minimize)
         Me.Controls.Add(Me.CloseButton)
         Me.Controls.Add(Me.Frame)
@@ -141,6 +141,6 @@ Partial Class Board
     Friend WithEvents Caption As System.Windows.Forms.Label
     Friend WithEvents CloseButton As System.Windows.Forms.Button
     Friend WithEvents Minimize As System.Windows.Forms.Button
-    Friend WithEvents Button1 As System.Windows.Forms.Button
+    Friend WithEvents AboutButton As System.Windows.Forms.Button
 
 End Class

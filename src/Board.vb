@@ -136,7 +136,7 @@ Public Class Board
 
     End Sub
 
-    Private Sub Closing_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles CloseButton.Click
+    Private Sub CloseButton_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles CloseButton.Click
         Me.Close()
     End Sub
 
@@ -161,7 +161,7 @@ Public Class Board
         WinAPIs_Boolean = WinAPIs.ShowWindow(DOSBox_Handle, 6)
     End Sub
 
-    Private Sub Button1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button1.Click
+    Private Sub AboutButton_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles AboutButton.Click
         MsgBox("PoP Overall - Version 1.0" & vbCrLf & vbCrLf & _
             "It is a tool to hack DOSBox to change PoP game output." & vbCrLf & _
             "It is valid for PoP1 and PoP2 games with all their versions." & vbCrLf & vbCrLf & _
