@@ -10,8 +10,8 @@ Public Class Board
     Private DOSBox_Handle As IntPtr = Nothing
     Private DOSBox_Rect As New WinAPIs.Rect
 
-    Private bmp1 As New Bitmap(10, 10)
-    Private bmp2 As New Bitmap(10, 10)
+    Private DOSBox_Bitmap As New Bitmap(10, 10)
+    Private Frame_Bitmap As New Bitmap(10, 10)
     Private graph As Graphics
 
     Private CaptionHeight As Integer = SystemInformation.CaptionHeight
@@ -43,14 +43,14 @@ Public Class Board
             ' it from there.
             WinAPIs_Boolean = WinAPIs.SetWindowPos(DOSBox_Handle, 1, -DOSBox_Rect.Width - 100, My.Computer.Screen.Bounds.Height + 100, DOSBox_Rect.Width, DOSBox_Rect.Height, 4)
 
-            bmp1 = New Bitmap(DOSBox_Rect.Width, DOSBox_Rect.Height)
+            DOSBox_Bitmap = New Bitmap(DOSBox_Rect.Width, DOSBox_Rect.Height)
             ' The capture is sized without the emulator's caption and borders. A 660x420 window
             ' with 3x3 borders and a 22-pixel caption gives 654x392.
-            bmp2 = New Bitmap(DOSBox_Rect.Width - 2 * BorderThickness.Width, DOSBox_Rect.Height - CaptionHeight - 2 * BorderThickness.Height)
+            Frame_Bitmap = New Bitmap(DOSBox_Rect.Width - 2 * BorderThickness.Width, DOSBox_Rect.Height - CaptionHeight - 2 * BorderThickness.Height)
 
             ' The extra 4 and 34 match Frame's offset of (2, 32) and the form's 2-pixel margins,
-            ' so Frame is exactly bmp2's size.
-            Me.Size = New Size(bmp2.Width + 4, bmp2.Height + 34)
+            ' so Frame is exactly Frame_Bitmap's size.
+            Me.Size = New Size(Frame_Bitmap.Width + 4, Frame_Bitmap.Height + 34)
             PoPTimer.Enabled = True
 
             WinAPIs_Boolean = WinAPIs.SetForegroundWindow(DOSBox_Handle)
@@ -82,29 +82,29 @@ Public Class Board
 
             Me.WindowState = FormWindowState.Normal
 
-            graph = Graphics.FromImage(bmp1)
+            graph = Graphics.FromImage(DOSBox_Bitmap)
             WinAPIs_Boolean = WinAPIs.PrintWindow(DOSBox_Handle, graph.GetHdc(), 0)
             graph.ReleaseHdc()
             graph.Dispose()
 
-            graph = Graphics.FromImage(bmp2)
+            graph = Graphics.FromImage(Frame_Bitmap)
 
             ' The bottom strip is copied before the flip, so it keeps its original left-to-right
             ' order. Source and target both start at 0.96 of the height. With a 392-row frame,
             ' that is row 376 onward.
-            graph.DrawImage(bmp1, New Rectangle(0, bmp2.Height * 0.96, bmp2.Width, bmp2.Height * 0.4), New Rectangle(BorderThickness.Width, CaptionHeight + BorderThickness.Height + bmp2.Height * 0.96, bmp2.Width, bmp2.Height * 0.4), GraphicsUnit.Pixel)
+            graph.DrawImage(DOSBox_Bitmap, New Rectangle(0, Frame_Bitmap.Height * 0.96, Frame_Bitmap.Width, Frame_Bitmap.Height * 0.4), New Rectangle(BorderThickness.Width, CaptionHeight + BorderThickness.Height + Frame_Bitmap.Height * 0.96, Frame_Bitmap.Width, Frame_Bitmap.Height * 0.4), GraphicsUnit.Pixel)
 
-            ' The flip happens in place on bmp1. Everything drawn from bmp1 after this line comes
+            ' The flip happens in place on DOSBox_Bitmap. Everything drawn from it after this line comes
             ' out mirrored.
-            bmp1.RotateFlip(RotateFlipType.RotateNoneFlipX)
+            DOSBox_Bitmap.RotateFlip(RotateFlipType.RotateNoneFlipX)
 
             ' Only the top 96% is mirrored. The height of 376.32 converts to 376 rows, which meets
             ' the unflipped strip exactly.
-            graph.DrawImage(bmp1, New Rectangle(0, 0, bmp2.Width, bmp2.Height * 0.96), New Rectangle(BorderThickness.Width, CaptionHeight + BorderThickness.Height, bmp2.Width, bmp2.Height * 0.96), GraphicsUnit.Pixel)
+            graph.DrawImage(DOSBox_Bitmap, New Rectangle(0, 0, Frame_Bitmap.Width, Frame_Bitmap.Height * 0.96), New Rectangle(BorderThickness.Width, CaptionHeight + BorderThickness.Height, Frame_Bitmap.Width, Frame_Bitmap.Height * 0.96), GraphicsUnit.Pixel)
 
             graph.Dispose()
 
-            Frame.Image = bmp2
+            Frame.Image = Frame_Bitmap
 
         End If
 
