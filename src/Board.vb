@@ -158,7 +158,7 @@ Public Class Board
     End Sub
 
     Private Sub Minimize_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Minimize.Click
-        WinAPIs_Boolean = WinAPIs.ShowWindow(DOSBox_Handle, 6)
+        WinAPIs_Boolean = WinAPIs.ShowWindow(DOSBox_Handle, AppWinStyle.MinimizedNoFocus)
     End Sub
 
     Private Sub AboutButton_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles AboutButton.Click
